@@ -1,0 +1,32 @@
+Imports System.Runtime.Serialization
+
+''' <summary>
+''' Job carries only JobID and JobTitle over the data contract.
+''' </summary>
+<DataContract>
+<Serializable>
+Public Class Job
+
+    Private sJobID As Integer
+    Private sJobTitle As String
+
+    <DataMember>
+    Public Property JobID() As Integer
+        Get
+            Return sJobID
+        End Get
+        Set(ByVal value As Integer)
+            sJobID = value
+        End Set
+    End Property
+    <DataMember>
+    Public Property JobTitle() As String
+        Get
+            Return sJobTitle
+        End Get
+        Set(ByVal value As String)
+            sJobTitle = value
+        End Set
+    End Property
+
+End Class
