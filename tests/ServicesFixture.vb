@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.ServiceModel.Web
+Imports System.Text.RegularExpressions
 Imports System.Web.Script.Serialization
 Imports MySqlConnector
 Imports Xunit
@@ -19,6 +20,7 @@ Public Class ServicesFixture
 
     Public Sub New()
         RunSql("MainDb", "AppUser", File.ReadAllText("SeedMainDb.sql"))
+        RunSql("OrganisationDb", "OrganisationUser", File.ReadAllText("SeedOrganisationDb.sql"))
         uHosts = Host.ServiceHosts.StartServices(BaseAddress)
     End Sub
 
@@ -34,10 +36,18 @@ Public Class ServicesFixture
         End Using
     End Sub
 
+    ''' <summary>A row that a test's own query reads back from a database.</summary>
+    Public Shared Function QueryRow(sDatabase As String, sUser As String, sSql As String) As Dictionary(Of String, Object)
+        Using uConnection = Connect(sDatabase, sUser), uCommand As New MySqlCommand(sSql, uConnection), uReader = uCommand.ExecuteReader()
+            Assert.True(uReader.Read())
+            Return Enumerable.Range(0, uReader.FieldCount).ToDictionary(Function(i) uReader.GetName(i), Function(i) uReader.GetValue(i))
+        End Using
+    End Function
+
     ''' <summary>A GET on the address scheme, its JSON answer parsed.</summary>
     Public Shared Function GetJson(sPath As String) As Object
         Using uClient As New WebClient
-            Return New JavaScriptSerializer().DeserializeObject(uClient.DownloadString(BaseAddress & sPath))
+            Return Parse(uClient.DownloadString(BaseAddress & sPath))
         End Using
     End Function
 
@@ -45,8 +55,15 @@ Public Class ServicesFixture
     Public Shared Function PostJson(sPath As String, sBody As String) As Object
         Using uClient As New WebClient
             uClient.Headers(HttpRequestHeader.ContentType) = "application/json"
-            Return New JavaScriptSerializer().DeserializeObject(uClient.UploadString(BaseAddress & sPath, "POST", sBody))
+            Return Parse(uClient.UploadString(BaseAddress & sPath, "POST", sBody))
         End Using
+    End Function
+
+    ''' <summary>
+    ''' Mono's JavaScriptSerializer reads no time zone in a /Date(...)/ value, so it is dropped first.
+    ''' </summary>
+    Private Shared Function Parse(sJson As String) As Object
+        Return New JavaScriptSerializer().DeserializeObject(Regex.Replace(sJson, "(Date\(-?\d+)[+-]\d{4}\)", "$1)"))
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

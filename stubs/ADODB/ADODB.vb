@@ -41,11 +41,12 @@ Public Class Connection
 
     Friend Function CreateConnection() As MySqlConnection
         Dim uOleDb As New DbConnectionStringBuilder With {.ConnectionString = ConnectionString}
+        Dim Part = Function(sKey As String) If(uOleDb.ContainsKey(sKey), CStr(uOleDb(sKey)), "")
         Dim uBuilder As New MySqlConnectionStringBuilder With {
-            .Server = If(Environment.GetEnvironmentVariable("ADODB_SERVER"), uOleDb("Server")),
-            .UserID = uOleDb("User ID"),
-            .Password = uOleDb("Password"),
-            .Database = uOleDb("DATABASE")}
+            .Server = If(Environment.GetEnvironmentVariable("ADODB_SERVER"), Part("Server")),
+            .UserID = Part("User ID"),
+            .Password = Part("Password"),
+            .Database = Part("DATABASE")}
         Return New MySqlConnection(uBuilder.ConnectionString)
     End Function
 End Class
