@@ -11,6 +11,10 @@ Public Class SaveErrorTests
     <InlineData("TimesheetService.svc/NewTimeSheetRecord")>
     <InlineData("TimesheetService.svc/SaveTimesheetDetails")>
     <InlineData("LanneTixService.svc/SaveLead")>
+    <InlineData("Lordedor.svc/SaveClientContact?sUserID=9001&sOrganisationID=9001")>
+    <InlineData("Lordedor.svc/UpdateClientJob?sUserID=9001&sOrganisationID=9001")>
+    <InlineData("Lordedor.svc/SaveClientProductService?sUserID=9001&sOrganisationID=9001")>
+    <InlineData("Lordedor.svc/SaveClientDevice?sUserID=9001&sOrganisationID=9001")>
     Public Sub Saves_RejectABodyThatGivesNoObject(sPath As String)
         Dim uResult = ServicesFixture.PostJson(sPath, "")
         Assert.Equal("0", uResult("WasSuccessful"))

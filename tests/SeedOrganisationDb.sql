@@ -10,3 +10,10 @@ REPLACE INTO Job (JobID, ClientID, UserID, JobTitle, Notes, StatusID, FinancialV
     (9001, 9001, 9001, 'Relamp the north stand', 'Six masts', 9001, 1250.50),
     (9002, 9002, 9001, 'Survey the floodlights', NULL, 9002, NULL),
     (9003, 9001, 9002, 'Replace a mast', NULL, 9001, 400);
+DELETE FROM ClientContact WHERE ClientID >= 9000;
+DELETE FROM ClientProductService WHERE ClientID >= 9000;
+DELETE FROM ClientDevice WHERE ClientID >= 9000;
+REPLACE INTO DeviceType VALUES (9001, 'Router'), (9002, 'Camera');
+INSERT INTO ClientContact (ContactID, ClientID, Title, Forename, Surname) VALUES (9001, 9001, 'Ms', 'Jo', 'Bloggs');
+INSERT INTO ClientProductService (ProductServiceID, ClientID, Description) VALUES (9001, 9001, 'Broadband');
+INSERT INTO ClientDevice (DeviceID, ClientID, DeviceTypeID, Description) VALUES (9001, 9001, 9001, 'Office router');
