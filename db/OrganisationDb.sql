@@ -247,5 +247,191 @@ DELIMITER ;
 CREATE OR REPLACE PROCEDURE ClientDevice_GetDeviceTypes()
     SELECT t.DeviceTypeID AS ID, t.DeviceTypeDescription AS `Value` FROM DeviceType t ORDER BY t.DeviceTypeID;
 
+-- The floodlight maintenance survey
+
+CREATE TABLE IF NOT EXISTS ClientSites (
+    SiteID INT AUTO_INCREMENT PRIMARY KEY,
+    ClientID INT NOT NULL,
+    Name VARCHAR(250) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ManufacturerType (ID INT PRIMARY KEY, Description VARCHAR(100) NOT NULL);
+CREATE TABLE IF NOT EXISTS LampType (ID INT PRIMARY KEY, Description VARCHAR(100) NOT NULL);
+CREATE TABLE IF NOT EXISTS PitchType (ID INT PRIMARY KEY, Description VARCHAR(100) NOT NULL);
+CREATE TABLE IF NOT EXISTS MastType (ID INT PRIMARY KEY, Description VARCHAR(100) NOT NULL);
+CREATE TABLE IF NOT EXISTS EarthingType (ID INT PRIMARY KEY, Description VARCHAR(100) NOT NULL);
+CREATE TABLE IF NOT EXISTS AssessmentType (ID INT PRIMARY KEY, Description VARCHAR(100) NOT NULL);
+CREATE TABLE IF NOT EXISTS ConditionCodeType (ID INT PRIMARY KEY, Description VARCHAR(100) NOT NULL);
+CREATE TABLE IF NOT EXISTS Manufacturer (
+    ID INT PRIMARY KEY,
+    ManufacturerTypeID INT NOT NULL,
+    Description VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS MaintenanceHeader (
+    JobID INT PRIMARY KEY,
+    PitchTypeID INT,
+    EstimatedYearBuilt VARCHAR(8),
+    ExtentofInstallation VARCHAR(500),
+    InspectionLimitations VARCHAR(500),
+    SummaryOfCondition VARCHAR(500),
+    OverallAssessmentOfInstallation INT,
+    TravelTime DOUBLE,
+    WorkTime DOUBLE
+);
+
+CREATE TABLE IF NOT EXISTS MaintenanceMast (
+    MastID INT AUTO_INCREMENT PRIMARY KEY,
+    JobID INT NOT NULL,
+    MastManufacturerID INT,
+    YearNo VARCHAR(8),
+    MastTypeID INT,
+    Height INT,
+    FixingBoltCentres INT,
+    FixingBoltDiameter INT,
+    EarthingTypeID INT,
+    Impedance DOUBLE,
+    FloodlightManufacturerID INT,
+    FloodlightModelID INT,
+    LampTypeID INT,
+    FloodlightQuantity INT,
+    PitchPositionHeight INT,
+    PitchPositionWidth INT,
+    GridNumber INT,
+    Notes VARCHAR(2000)
+);
+
+CREATE TABLE IF NOT EXISTS MaintenanceMastItem (
+    ItemID INT AUTO_INCREMENT PRIMARY KEY,
+    JobID INT NOT NULL,
+    MastID INT NOT NULL,
+    Comment VARCHAR(500),
+    ConditionCode INT,
+    Recommendation VARCHAR(500),
+    ImageID VARCHAR(240),
+    ImageID2 VARCHAR(240)
+);
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetClients(IN UserID INT)
+    SELECT DISTINCT c.ClientID AS ID, c.ClientName AS `Value`
+    FROM Client c JOIN Job j ON j.ClientID = c.ClientID WHERE j.UserID = UserID ORDER BY c.ClientName;
+
+CREATE OR REPLACE PROCEDURE ClientSites_LoadRecords(IN ClientID INT)
+    SELECT s.SiteID AS ID, s.Name AS `Value` FROM ClientSites s WHERE s.ClientID = ClientID ORDER BY s.SiteID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetManufacturerTypes()
+    SELECT t.ID, t.Description AS `Value` FROM ManufacturerType t ORDER BY t.ID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetLampTypes()
+    SELECT t.ID, t.Description AS `Value` FROM LampType t ORDER BY t.ID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetPitchTypes()
+    SELECT t.ID, t.Description AS `Value` FROM PitchType t ORDER BY t.ID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetMastTypes()
+    SELECT t.ID, t.Description AS `Value` FROM MastType t ORDER BY t.ID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetEarthingTypes()
+    SELECT t.ID, t.Description AS `Value` FROM EarthingType t ORDER BY t.ID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetAssessmentTypes()
+    SELECT t.ID, t.Description AS `Value` FROM AssessmentType t ORDER BY t.ID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetConditionCodeTypes()
+    SELECT t.ID, t.Description AS `Value` FROM ConditionCodeType t ORDER BY t.ID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetManufacturer(IN ManufacturerType INT)
+    SELECT m.ID, m.Description AS `Value` FROM Manufacturer m WHERE m.ManufacturerTypeID = ManufacturerType ORDER BY m.ID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_GetJobsByClient(IN ClientID INT)
+    SELECT j.JobID AS ID, j.JobTitle AS `Value` FROM Job j WHERE j.ClientID = ClientID ORDER BY j.JobID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_SaveHeaderData(IN JobID INT, IN PitchTypeID INT, IN EstimatedYearBuilt VARCHAR(8),
+    IN ExtentofInstallation VARCHAR(500), IN InspectionLimitations VARCHAR(500), IN SummaryOfCondition VARCHAR(500),
+    IN OverallAssessmentOfInstallation INT, IN TravelTime DOUBLE, IN WorkTime DOUBLE)
+    REPLACE INTO MaintenanceHeader VALUES (JobID, PitchTypeID, EstimatedYearBuilt, ExtentofInstallation,
+        InspectionLimitations, SummaryOfCondition, OverallAssessmentOfInstallation, TravelTime, WorkTime);
+
+CREATE OR REPLACE PROCEDURE Maintenance_LoadHeaderData(IN JobID INT)
+    SELECT h.* FROM MaintenanceHeader h WHERE h.JobID = JobID;
+
+-- A MastID of 0 adds a mast to the job; another changes that one.
+DELIMITER //
+CREATE OR REPLACE PROCEDURE Maintenance_SaveMastData(IN JobID INT, IN MastID INT, IN MastManufacturerID INT,
+    IN YearNo VARCHAR(8), IN MastTypeID INT, IN Height INT, IN FixingBoltCentres INT, IN FixingBoltDiameter INT,
+    IN EarthingTypeID INT, IN Impedance DOUBLE, IN FloodlightManufacturerID INT, IN FloodlightModelID INT,
+    IN LampTypeID INT, IN FloodlightQuantity INT, IN PitchPositionHeight INT, IN PitchPositionWidth INT,
+    IN GridNumber INT, IN Notes VARCHAR(2000))
+BEGIN
+    IF MastID = 0 THEN
+        INSERT INTO MaintenanceMast (JobID) VALUES (JobID);
+        SET MastID = LAST_INSERT_ID();
+    END IF;
+    UPDATE MaintenanceMast m SET m.MastManufacturerID = MastManufacturerID, m.YearNo = YearNo, m.MastTypeID = MastTypeID,
+        m.Height = Height, m.FixingBoltCentres = FixingBoltCentres, m.FixingBoltDiameter = FixingBoltDiameter,
+        m.EarthingTypeID = EarthingTypeID, m.Impedance = Impedance, m.FloodlightManufacturerID = FloodlightManufacturerID,
+        m.FloodlightModelID = FloodlightModelID, m.LampTypeID = LampTypeID, m.FloodlightQuantity = FloodlightQuantity,
+        m.PitchPositionHeight = PitchPositionHeight, m.PitchPositionWidth = PitchPositionWidth,
+        m.GridNumber = GridNumber, m.Notes = Notes
+    WHERE m.JobID = JobID AND m.MastID = MastID;
+    SELECT MastID AS NewMastID;
+END //
+DELIMITER ;
+
+-- The list of a job's masts names the floodlight columns FloodManufacturerID and FloodModelID.
+CREATE OR REPLACE PROCEDURE Maintenance_LoadMastRecords(IN JobID INT)
+    SELECT m.*, m.FloodlightManufacturerID AS FloodManufacturerID, m.FloodlightModelID AS FloodModelID
+    FROM MaintenanceMast m WHERE m.JobID = JobID ORDER BY m.MastID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_LoadMastRecord(IN JobID INT, IN MastID INT)
+    SELECT m.* FROM MaintenanceMast m WHERE m.JobID = JobID AND m.MastID = MastID;
+
+-- An ItemID of 0 adds an item to the mast; another changes that one.
+DELIMITER //
+CREATE OR REPLACE PROCEDURE Maintenance_SaveMastItemData(IN JobID INT, IN MastID INT, IN ItemID INT,
+    IN Comment VARCHAR(500), IN ConditionCode INT, IN Recommendation VARCHAR(500), IN ImageID VARCHAR(240),
+    IN ImageID2 VARCHAR(240))
+BEGIN
+    IF ItemID = 0 THEN
+        INSERT INTO MaintenanceMastItem (JobID, MastID) VALUES (JobID, MastID);
+        SET ItemID = LAST_INSERT_ID();
+    END IF;
+    UPDATE MaintenanceMastItem i SET i.Comment = Comment, i.ConditionCode = ConditionCode,
+        i.Recommendation = Recommendation, i.ImageID = ImageID, i.ImageID2 = ImageID2
+    WHERE i.JobID = JobID AND i.MastID = MastID AND i.ItemID = ItemID;
+    SELECT ItemID AS NewMastItemID;
+END //
+DELIMITER ;
+
+CREATE OR REPLACE PROCEDURE Maintenance_LoadMastItemRecords(IN JobID INT, IN MastID INT)
+    SELECT i.* FROM MaintenanceMastItem i WHERE i.JobID = JobID AND i.MastID = MastID ORDER BY i.ItemID;
+
+CREATE OR REPLACE PROCEDURE Maintenance_LoadMastItemRecord(IN JobID INT, IN MastID INT, IN ItemID INT)
+    SELECT i.* FROM MaintenanceMastItem i WHERE i.JobID = JobID AND i.MastID = MastID AND i.ItemID = ItemID;
+
+DELIMITER //
+CREATE OR REPLACE PROCEDURE Maintenance_ReplicateMast(IN JobID INT, IN MastID INT)
+BEGIN
+    INSERT INTO MaintenanceMast (JobID, MastManufacturerID, YearNo, MastTypeID, Height, FixingBoltCentres,
+        FixingBoltDiameter, EarthingTypeID, Impedance, FloodlightManufacturerID, FloodlightModelID, LampTypeID,
+        FloodlightQuantity, PitchPositionHeight, PitchPositionWidth, GridNumber, Notes)
+    SELECT m.JobID, m.MastManufacturerID, m.YearNo, m.MastTypeID, m.Height, m.FixingBoltCentres,
+        m.FixingBoltDiameter, m.EarthingTypeID, m.Impedance, m.FloodlightManufacturerID, m.FloodlightModelID,
+        m.LampTypeID, m.FloodlightQuantity, m.PitchPositionHeight, m.PitchPositionWidth, m.GridNumber, m.Notes
+    FROM MaintenanceMast m WHERE m.JobID = JobID AND m.MastID = MastID;
+    SELECT LAST_INSERT_ID() AS NewMastID;
+END //
+
+CREATE OR REPLACE PROCEDURE Maintenance_RemoveMast(IN JobID INT, IN MastID INT)
+BEGIN
+    DELETE FROM MaintenanceMastItem WHERE MaintenanceMastItem.JobID = JobID AND MaintenanceMastItem.MastID = MastID;
+    DELETE FROM MaintenanceMast WHERE MaintenanceMast.JobID = JobID AND MaintenanceMast.MastID = MastID;
+END //
+DELIMITER ;
+
+CREATE OR REPLACE PROCEDURE Maintenance_RemoveMastItem(IN JobID INT, IN MastID INT, IN MastItemID INT)
+    DELETE FROM MaintenanceMastItem
+    WHERE MaintenanceMastItem.JobID = JobID AND MaintenanceMastItem.MastID = MastID AND MaintenanceMastItem.ItemID = MastItemID;
+
 CREATE USER IF NOT EXISTS 'OrganisationUser'@'localhost' IDENTIFIED BY 'PASSWORD_PLACEHOLDER';
 GRANT ALL ON OrganisationDb.* TO 'OrganisationUser'@'localhost';

@@ -24,16 +24,14 @@ Public Class LordedorTests
     <InlineData("GetClientProductServiceList?sClientID=9001", "9001 Broadband")>
     <InlineData("GetClientDeviceList?sClientID=9001", "9001 Office router")>
     Public Sub ClientLists_GiveTheIDAndValueOfEachRow(sOperation As String, sExpected As String)
-        Dim uList As Object() = ServicesFixture.GetJson($"Lordedor.svc/{sOperation}&{Ann}")
-        Assert.Equal(sExpected, String.Join("|", uList.Select(Function(c) $"{c("TypeID")} {c("TypeDescription")}")))
+        Assert.Equal(sExpected, String.Join("|", ServicesFixture.GetLookup($"Lordedor.svc/{sOperation}&{Ann}")))
     End Sub
 
     <Theory>
     <InlineData("GetClientJobStatusList", "9001 Open")>
     <InlineData("GetDeviceTypeList", "9002 Camera")>
     Public Sub TypeLists_HoldTheirEntries(sOperation As String, sExpected As String)
-        Dim uList As Object() = ServicesFixture.GetJson($"Lordedor.svc/{sOperation}?{Ann}")
-        Assert.Contains(sExpected, uList.Select(Function(c) $"{c("TypeID")} {c("TypeDescription")}"))
+        Assert.Contains(sExpected, ServicesFixture.GetLookup($"Lordedor.svc/{sOperation}?{Ann}"))
     End Sub
 
     <Fact>

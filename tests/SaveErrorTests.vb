@@ -15,6 +15,9 @@ Public Class SaveErrorTests
     <InlineData("Lordedor.svc/UpdateClientJob?sUserID=9001&sOrganisationID=9001")>
     <InlineData("Lordedor.svc/SaveClientProductService?sUserID=9001&sOrganisationID=9001")>
     <InlineData("Lordedor.svc/SaveClientDevice?sUserID=9001&sOrganisationID=9001")>
+    <InlineData("PritetoMaintenanceService.svc/SaveMaintenanceHeaderData?sUserID=9001&sOrganisationID=9001")>
+    <InlineData("PritetoMaintenanceService.svc/SaveMaintenanceMastData?sUserID=9001&sOrganisationID=9001")>
+    <InlineData("PritetoMaintenanceService.svc/SaveMaintenanceMastItem?sUserID=9001&sOrganisationID=9001")>
     Public Sub Saves_RejectABodyThatGivesNoObject(sPath As String)
         Dim uResult = ServicesFixture.PostJson(sPath, "")
         Assert.Equal("0", uResult("WasSuccessful"))

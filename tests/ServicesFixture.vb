@@ -51,6 +51,11 @@ Public Class ServicesFixture
         End Using
     End Function
 
+    ''' <summary>A list of ComboLookup entries as "TypeID TypeDescription".</summary>
+    Public Shared Function GetLookup(sPath As String) As String()
+        Return DirectCast(GetJson(sPath), Object()).Select(Function(c) $"{c("TypeID")} {c("TypeDescription")}").ToArray()
+    End Function
+
     ''' <summary>A POST of a JSON body, its JSON answer parsed.</summary>
     Public Shared Function PostJson(sPath As String, sBody As String) As Object
         Using uClient As New WebClient
