@@ -11,12 +11,12 @@ CREATE TABLE IF NOT EXISTS Organisation (
 -- UserPassword holds the bcrypt of SHA512Hash of the password.
 CREATE TABLE IF NOT EXISTS UserDetails (
     UserID INT AUTO_INCREMENT PRIMARY KEY,
-    EmailAddress VARCHAR(30) NOT NULL UNIQUE,
+    EmailAddress VARCHAR(200) NOT NULL UNIQUE,
     UserPassword VARCHAR(100) NOT NULL,
     OrganisationID INT NOT NULL
 );
 
-CREATE OR REPLACE PROCEDURE UserDetails_GetLoginDetails(IN EmailAddress VARCHAR(30))
+CREATE OR REPLACE PROCEDURE UserDetails_GetLoginDetails(IN EmailAddress VARCHAR(200))
     SELECT u.UserID, u.OrganisationID, u.UserPassword
     FROM UserDetails u WHERE u.EmailAddress = EmailAddress;
 

@@ -8,8 +8,8 @@ Public Class GlobalServices
 	Implements IGlobalServices
 
 	''' <summary>
-	''' Returns OK with user and organisation IDs only on a hash match, FAIL otherwise, and an
-	''' unfilled result when an exception is thrown.
+	''' Returns OK with user and organisation IDs only on a hash match, FAIL otherwise, and FAIL
+	''' with the exception's message when one is thrown.
 	''' </summary>
 	Public Function ValidateLogin(ByVal sEmailAddress As String, ByVal sPassword As String) As LoginResult Implements IGlobalServices.ValidateLogin
         Dim uResults As New LoginResult
@@ -32,7 +32,7 @@ Public Class GlobalServices
                 .CommandType = CommandTypeEnum.adCmdStoredProc
                 ' Zero lets the stored procedure run without a time limit.
                 .CommandTimeout = 0
-                .Parameters.Append(.CreateParameter("@EmailAddress", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 30, sEmailAddress))
+                .Parameters.Append(.CreateParameter("@EmailAddress", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 200, sEmailAddress))
                 .CommandText = "UserDetails_GetLoginDetails"
                 uRS = .Execute
             End With
@@ -40,8 +40,8 @@ Public Class GlobalServices
             ' If several rows match the address, the last row's values are kept.
             While Not uRS.EOF
                 sDBaseHash = CStr(If(IsDBNull(uRS.Fields("UserPassword").Value), "", uRS.Fields("UserPassword").Value))
-                iUserID = CInt(If(IsDBNull(uRS.Fields("UserID").Value), "", uRS.Fields("UserID").Value))
-                iOrganisationID = CInt(If(IsDBNull(uRS.Fields("OrganisationID").Value), "", uRS.Fields("OrganisationID").Value))
+                iUserID = CInt(If(IsDBNull(uRS.Fields("UserID").Value), 0, uRS.Fields("UserID").Value))
+                iOrganisationID = CInt(If(IsDBNull(uRS.Fields("OrganisationID").Value), 0, uRS.Fields("OrganisationID").Value))
                 uRS.MoveNext()
             End While
             uRS = Nothing
@@ -65,6 +65,8 @@ Public Class GlobalServices
 
         Catch ex As Exception
             If Err.Number Then Console.WriteLine(ex.Message)
+            uResults.WasSuccessful = "FAIL"
+            uResults.StatusDescription = ex.Message
         Finally
             If bConnection Then CloseConnection()
         End Try

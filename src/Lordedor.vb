@@ -54,6 +54,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -100,6 +101,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -155,6 +157,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -265,6 +268,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -312,6 +316,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -364,6 +369,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -465,6 +471,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -511,6 +518,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -563,6 +571,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -670,6 +679,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -724,6 +734,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -829,6 +840,7 @@ Public Class Lordedor
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try

@@ -23,14 +23,14 @@ Public Class PritetoMaintenanceService
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
                 .CommandTimeout = 0
-                .Parameters.Append(.CreateParameter("@EmailAddress", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 30, sEmailAddress))
+                .Parameters.Append(.CreateParameter("@EmailAddress", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 200, sEmailAddress))
                 .CommandText = "UserDetails_GetLoginDetails"
                 uRecordset = .Execute
             End With
             While Not uRecordset.EOF
                 sHashedPassword = If(IsDBNull(uRecordset.Fields("UserPassword").Value), "", uRecordset.Fields("UserPassword").Value)
-                uLoginResult.UserID = If(IsDBNull(uRecordset.Fields("UserID").Value), "", uRecordset.Fields("UserID").Value)
-                uLoginResult.OrganisationID = If(IsDBNull(uRecordset.Fields("OrganisationID").Value), "", uRecordset.Fields("OrganisationID").Value)
+                uLoginResult.UserID = If(IsDBNull(uRecordset.Fields("UserID").Value), 0, uRecordset.Fields("UserID").Value)
+                uLoginResult.OrganisationID = If(IsDBNull(uRecordset.Fields("OrganisationID").Value), 0, uRecordset.Fields("OrganisationID").Value)
                 uRecordset.MoveNext()
             End While
             uRecordset = Nothing
@@ -58,6 +58,8 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            uLoginResult.WasSuccessful = "FAIL"
+            uLoginResult.StatusDescription = ex.Message
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -105,6 +107,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -156,6 +159,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -202,6 +206,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -246,6 +251,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -288,6 +294,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -330,6 +337,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -372,6 +380,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -414,6 +423,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -458,6 +468,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -500,6 +511,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -542,6 +554,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -799,6 +812,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -850,7 +864,7 @@ Public Class PritetoMaintenanceService
                 oMastRecord.PitchPositionHeight = If(IsDBNull(uRecordset("PitchPositionHeight").Value), 0, uRecordset("PitchPositionHeight").Value)
                 oMastRecord.PitchPositionWidth = If(IsDBNull(uRecordset("PitchPositionWidth").Value), 0, uRecordset("PitchPositionWidth").Value)
                 oMastRecord.GridNumber = If(IsDBNull(uRecordset("GridNumber").Value), 0, uRecordset("GridNumber").Value)
-                oMastRecord.Notes = If(IsDBNull(uRecordset("Notes").Value), 0, uRecordset("Notes").Value)
+                oMastRecord.Notes = If(IsDBNull(uRecordset("Notes").Value), "", uRecordset("Notes").Value)
                 oAllMastRecords.Add(oMastRecord)
                 uRecordset.MoveNext()
             End While
@@ -859,6 +873,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -912,7 +927,7 @@ Public Class PritetoMaintenanceService
                 oMastRecord.PitchPositionHeight = If(IsDBNull(uRecordset("PitchPositionHeight").Value), 0, uRecordset("PitchPositionHeight").Value)
                 oMastRecord.PitchPositionWidth = If(IsDBNull(uRecordset("PitchPositionWidth").Value), 0, uRecordset("PitchPositionWidth").Value)
                 oMastRecord.GridNumber = If(IsDBNull(uRecordset("GridNumber").Value), 0, uRecordset("GridNumber").Value)
-                oMastRecord.Notes = If(IsDBNull(uRecordset("Notes").Value), 0, uRecordset("Notes").Value)
+                oMastRecord.Notes = If(IsDBNull(uRecordset("Notes").Value), "", uRecordset("Notes").Value)
                 oAllMastRecords.Add(oMastRecord)
                 uRecordset.MoveNext()
             End While
@@ -921,6 +936,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -973,6 +989,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try
@@ -1027,6 +1044,7 @@ Public Class PritetoMaintenanceService
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
         Finally
             If bConnection Then CloseConnection()
         End Try

@@ -70,6 +70,7 @@ Public Class TimesheetService
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
 
         Finally
 
@@ -187,7 +188,7 @@ Public Class TimesheetService
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
                 .CommandTimeout = 0
 
-                .Parameters.Append(.CreateParameter("@EmailAddress", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 30, sEmailAddress))
+                .Parameters.Append(.CreateParameter("@EmailAddress", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 200, sEmailAddress))
 
                 .CommandText = "UserDetails_GetLoginDetails"
 
@@ -197,8 +198,8 @@ Public Class TimesheetService
 
             Do While Not uRs.EOF
                 sPasswordInDatabase = If(IsDBNull(uRs.Fields("UserPassword").Value), "", uRs.Fields("UserPassword").Value)
-                loginresult.UserID = If(IsDBNull(uRs.Fields("UserID").Value), "", uRs.Fields("UserID").Value)
-                loginresult.OrganisationID = If(IsDBNull(uRs.Fields("OrganisationID").Value), "", uRs.Fields("OrganisationID").Value)
+                loginresult.UserID = If(IsDBNull(uRs.Fields("UserID").Value), 0, uRs.Fields("UserID").Value)
+                loginresult.OrganisationID = If(IsDBNull(uRs.Fields("OrganisationID").Value), 0, uRs.Fields("OrganisationID").Value)
                 uRs.MoveNext()
             Loop
 
@@ -228,6 +229,8 @@ Public Class TimesheetService
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            loginresult.WasSuccessful = "FAIL"
+            loginresult.StatusDescription = ex.Message
 
         Finally
 
@@ -296,6 +299,7 @@ Public Class TimesheetService
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
 
         Finally
 
@@ -369,7 +373,7 @@ Public Class TimesheetService
                 jobEngineerTime.Expenses = If(IsDBNull(uRs.Fields("Expenses").Value), 0, uRs.Fields("Expenses").Value)
                 jobEngineerTime.Subsistence = If(IsDBNull(uRs.Fields("Subsistence").Value), 0, uRs.Fields("Subsistence").Value)
                 jobEngineerTime.Mileage = If(IsDBNull(uRs.Fields("Mileage").Value), 0, uRs.Fields("Mileage").Value)
-                jobEngineerTime.BriefNotes = If(IsDBNull(uRs.Fields("BriefNotes").Value), 0, uRs.Fields("BriefNotes").Value)
+                jobEngineerTime.BriefNotes = If(IsDBNull(uRs.Fields("BriefNotes").Value), "", uRs.Fields("BriefNotes").Value)
 
                 listJobEngineerTimes.Add(jobEngineerTime)
 
@@ -384,6 +388,7 @@ Public Class TimesheetService
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
 
         Finally
 
@@ -542,6 +547,7 @@ Public Class TimesheetService
             If Err.Number <> 0 Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
 
         Finally
 

@@ -1,20 +1,23 @@
 Imports ADODB
 
 ''' <summary>
-''' These module fields are shared by every call in the process.
+''' Each thread, and so each call, has its own copy of these module fields.
 ''' </summary>
 Module modGlobal
 
-    Public uDBase As ADODB.Connection
-    Public uCommand As ADODB.Command
+    <ThreadStatic> Public uDBase As ADODB.Connection
+    <ThreadStatic> Public uCommand As ADODB.Command
     ''' <summary>
     ''' bConnection marks a connection that the current caller opened and must close.
     ''' </summary>
-    Public bConnection As Boolean
+    <ThreadStatic> Public bConnection As Boolean
     Public bActive As Boolean = True
 
     Public Sub OpenConnection()
 
+        ' Err is kept per thread, and a call that ended in an exception leaves it set for the
+        ' check below.
+        Err.Clear()
         uDBase = New ADODB.Connection
         With uDBase
             .ConnectionString = "Provider=SQLOLEDB;Server=sql.example;User ID=AppUser;Password=PASSWORD_PLACEHOLDER;DATABASE=MainDb"
@@ -32,6 +35,7 @@ Module modGlobal
     ''' </summary>
     Public Sub OpenConnection(ByVal sDatabaseName As String, ByVal sDatabaseUser As String)
 
+        Err.Clear()
         uDBase = New ADODB.Connection
         With uDBase
             .ConnectionString = "Provider=SQLOLEDB;Server=sql.example" &
@@ -49,6 +53,7 @@ Module modGlobal
     End Sub
     Public Sub OpenZALLALORConnection()
 
+        Err.Clear()
         uDBase = New ADODB.Connection
         With uDBase
             .ConnectionString = "Provider=SQLOLEDB;Server=sql.example" &
@@ -66,9 +71,11 @@ Module modGlobal
     End Sub
 
     ''' <summary>
-    ''' Clearing both references makes the next Nothing check open a new connection.
+    ''' Closing an open connection and clearing both references makes the next Nothing check open
+    ''' a new connection.
     ''' </summary>
     Public Sub CloseConnection()
+        If Not uDBase Is Nothing AndAlso uDBase.State = ADODB.ObjectStateEnum.adStateOpen Then uDBase.Close()
         uDBase = Nothing
         uCommand = Nothing
     End Sub
@@ -133,6 +140,7 @@ Module modGlobal
             If Err.Number Then
                 Console.WriteLine(ex.Message)
             End If
+            Throw
 
         Finally
 

@@ -19,6 +19,9 @@ Public Class LoginTests
 
         Dim uUnknown = ServicesFixture.GetJson($"{sService}.svc/ValidateLogin?sEmailAddress=nobody@example.com&sPassword=secret")
         Assert.Equal("FAIL", uUnknown("WasSuccessful"))
+
+        Dim uLongAddress = ServicesFixture.GetJson($"{sService}.svc/ValidateLogin?sEmailAddress=dan.archer.of.northfield@example.com&sPassword=secret")
+        Assert.Equal("OK", uLongAddress("WasSuccessful"))
     End Sub
 
     <Theory>

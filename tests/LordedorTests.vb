@@ -1,3 +1,5 @@
+Imports System.Net
+Imports WCFTimesheetWebService
 Imports Xunit
 
 ''' <summary>
@@ -53,11 +55,30 @@ Public Class LordedorTests
     End Sub
 
     <Fact>
-    Public Sub SaveClientContact_AnswersTheMessageOfASaveTheDatabaseRefuses()
+    Public Sub SaveClientContact_AnswersTheMessageOfAFailedSave()
         Dim uRefused = ServicesFixture.PostJson($"Lordedor.svc/SaveClientContact?{Ann}",
             "{""ClientID"":9002,""ContactID"":0,""Title"":""Right Honourable Lord Mayor""}")
         Assert.Equal("0", uRefused("WasSuccessful"))
         Assert.Contains("Title", CStr(uRefused("Exception")))
+
+        Dim uNoLookup = ServicesFixture.PostJson("Lordedor.svc/SaveClientContact?sUserID=9001&sOrganisationID=99999999999", "{""ClientID"":9002,""ContactID"":0}")
+        Assert.Equal("0", uNoLookup("WasSuccessful"))
+        Assert.Contains("overflow", CStr(uNoLookup("Exception")))
+    End Sub
+
+    <Theory>
+    <InlineData("GetClient?sSearchString=gate")>
+    <InlineData("GetClientContact?sClientID=9001&sContactID=9001")>
+    <InlineData("GetClientJob?sJobID=9001")>
+    <InlineData("GetClientDevice?sClientID=9001&sDeviceID=9001")>
+    Public Sub ClientReads_FailWhenTheOrganisationsDatabaseCannotBeReached(sOperation As String)
+        Assert.Throws(Of WebException)(Function() ServicesFixture.GetJson($"Lordedor.svc/{sOperation}&sUserID=9003&sOrganisationID=9002"))
+    End Sub
+
+    <Fact>
+    Public Sub GetClient_AnswersEachOfManyCallsAtTheSameTime()
+        Dim uCalls = Enumerable.Range(0, 20).Select(Function(i) Task.Run(Function() New Lordedor().GetClient("9001", "9001", "gate"))).ToArray()
+        Assert.All(uCalls, Sub(uCall) Assert.Equal("Southgate Athletic", Assert.Single(uCall.Result).CompanyName))
     End Sub
 
     <Fact>

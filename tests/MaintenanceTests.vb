@@ -84,6 +84,10 @@ Public Class MaintenanceTests
             Assert.Equal(7, uMast("FloodlightModelID"))
             Assert.Equal("Rust at base", uMast("Notes"))
         Next
+
+        Dim iBareID As Integer = Post("SaveMaintenanceMastData", "{""JobID"":9002,""MastID"":0}")("ReturnValue")
+        Assert.Equal("", Load("LoadMaintenanceMastRecords?sJobID=9002").Last()("Notes"))
+        Assert.Equal("", Assert.Single(Load($"LoadMaintenanceMastRecord?sJobID=9002&sMastID={iBareID}"))("Notes"))
     End Sub
 
     <Fact>

@@ -10,7 +10,7 @@ Imports Xunit
 
 ''' <summary>
 ''' Seeds the tests' own rows, then starts the five services through host/'s code on their own
-''' port. The services share one connection in module fields, so the tests call them one at a time.
+''' port. The tests share those rows, so they run one at a time.
 ''' </summary>
 Public Class ServicesFixture
     Implements IDisposable

@@ -1,3 +1,4 @@
+Imports System.Net
 Imports WCFTimesheetWebService
 Imports Xunit
 
@@ -20,8 +21,8 @@ Public Class TimesheetTests
     End Sub
 
     <Fact>
-    Public Sub GetTimesheetRecord_IsEmptyForAUserOfNoKnownOrganisation()
-        Assert.Empty(ServicesFixture.GetJson("TimesheetService.svc/GetTimesheetRecord?sUserID=9001&sOrganisationID=9999"))
+    Public Sub GetTimesheetRecord_FailsForAUserOfNoKnownOrganisation()
+        Assert.Throws(Of WebException)(Function() ServicesFixture.GetJson("TimesheetService.svc/GetTimesheetRecord?sUserID=9001&sOrganisationID=9999"))
     End Sub
 
     <Fact>
@@ -43,6 +44,9 @@ Public Class TimesheetTests
         Assert.Equal("2", uEntry("NumberOfPeople"))
         Assert.Equal("Relamped", uEntry("BriefNotes"))
         Assert.Empty(ServicesFixture.GetJson($"TimesheetService.svc/GetTimesheetDetails?{Ann}&sJobID=9001&sDate=2026-12-16"))
+
+        ServicesFixture.PostJson("TimesheetService.svc/SaveTimesheetDetails", "{""JobID"":9001,""UserID"":9001,""OrganisationID"":9001,""DTDate"":""2026-12-17"",""TaskNo"":1}")
+        Assert.Equal("", Assert.Single(ServicesFixture.GetJson($"TimesheetService.svc/GetTimesheetDetails?{Ann}&sJobID=9001&sDate=2026-12-17"))("BriefNotes"))
     End Sub
 
     <Fact>

@@ -1,12 +1,17 @@
 ' Stand-in for Microsoft ADO (ADODB), which is COM and can't be had here. It holds only the
 ' members the services call and hands each command on to MySqlConnector against MariaDB, which
 ' stands in for SQL Server. The environment variable ADODB_SERVER, when set, replaces the
-' connection string's Server.
+' connection string's Server. Like ADO, it refuses a text longer than its parameter's size.
 Imports System.Data.Common
 Imports MySqlConnector
 
 Public Enum CommandTypeEnum
     adCmdStoredProc = 4
+End Enum
+
+Public Enum ObjectStateEnum
+    adStateClosed = 0
+    adStateOpen = 1
 End Enum
 
 Public Enum ParameterDirectionEnum
@@ -28,15 +33,21 @@ End Enum
 Public Class Connection
     Public Property ConnectionString As String
     Public Property CommandTimeout As Integer
+    Public Property State As ObjectStateEnum
 
     ''' <summary>
     ''' Checks the login at once, as ADO does, then lets the real connection go: each Execute
-    ''' opens its own, so dropping the references leaves nothing open.
+    ''' opens its own, so Close and dropping the references leave nothing open.
     ''' </summary>
     Public Sub Open()
         Using uConnection = CreateConnection()
             uConnection.Open()
         End Using
+        State = ObjectStateEnum.adStateOpen
+    End Sub
+
+    Public Sub Close()
+        State = ObjectStateEnum.adStateClosed
     End Sub
 
     Friend Function CreateConnection() As MySqlConnection
@@ -67,7 +78,9 @@ Public Class Parameter
         Select Case Type
             Case DataTypeEnum.adDate : Return CDate(Value)
             Case DataTypeEnum.adDBTime : Return CDate(Value).TimeOfDay
-            Case DataTypeEnum.adVarChar : Return CStr(Value)
+            Case DataTypeEnum.adVarChar
+                If Len(CStr(Value)) > Size Then Throw New ArgumentException($"The value of {Name} is longer than its size, {Size}.")
+                Return CStr(Value)
             Case DataTypeEnum.adDouble : Return CDbl(Value)
             Case DataTypeEnum.adCurrency : Return CDec(Value)
             Case DataTypeEnum.adBigInt : Return CLng(Value)
