@@ -25,7 +25,7 @@ Public Class GlobalServices
                 bConnection = True
             End If
 
-            uCommand = New CommandClass()
+            uCommand = New Command
             Dim uRS As Recordset
             With uCommand
                 .ActiveConnection = uDBase

@@ -17,7 +17,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             Dim uRecordset As ADODB.Recordset
             With uCommand
                 .ActiveConnection = uDBase
@@ -85,7 +85,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -137,7 +137,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -186,7 +186,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -230,7 +230,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -274,7 +274,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -317,7 +317,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -360,7 +360,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -403,7 +403,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -447,7 +447,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -491,7 +491,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -534,7 +534,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -593,7 +593,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -656,7 +656,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -730,7 +730,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -783,7 +783,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -835,7 +835,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -897,7 +897,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -960,7 +960,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -1014,7 +1014,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -1070,7 +1070,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -1111,7 +1111,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
@@ -1152,7 +1152,7 @@ Public Class PritetoMaintenanceService
                 bConnection = True
             End If
 
-            uCommand = New ADODB.CommandClass
+            uCommand = New ADODB.Command
             With uCommand
                 .ActiveConnection = uDBase
                 .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc

@@ -138,10 +138,6 @@ Public Class Command
     End Function
 End Class
 
-Public Class CommandClass
-    Inherits Command
-End Class
-
 Public Class Field
     Public Property Value As Object
 End Class
