@@ -76,12 +76,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -122,9 +122,9 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
             ' Because the database had an unreasonable limit of 250 characters set for address it was decided to restructure the site details
             ' currently Priteto is the only client that uses the site information
             ' any address or site related information is only held in the BMSPritetoLighting database and this has never been synchronised into the 
@@ -133,7 +133,7 @@ Public Class PritetoMaintenanceService
             If sDatabase = "BMSPritetoLighting" Then Return AMS_ClientSites
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -177,12 +177,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -221,12 +221,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -265,12 +265,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -308,12 +308,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -351,12 +351,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -394,12 +394,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -438,12 +438,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -482,12 +482,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -525,12 +525,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -585,11 +585,11 @@ Public Class PritetoMaintenanceService
             'The recordset was successfully deserialised into a MaintenanceHeader record
             'UI fields hydrate a single record object so no need for repeated INSERTS
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            Dim sDatabaseUser As String = ""
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -648,11 +648,11 @@ Public Class PritetoMaintenanceService
             'UI fields hydrate a single record object so no need for repeated INSERTS
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            Dim sDatabaseUser As String = ""
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -722,11 +722,11 @@ Public Class PritetoMaintenanceService
             'UI fields hydrate a single record object so no need for repeated INSERTS
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            Dim sDatabaseUser As String = ""
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -774,12 +774,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -826,12 +826,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -888,12 +888,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -951,12 +951,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -1005,12 +1005,12 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
+            Dim sDatabaseUser As String = ""
 
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -1062,11 +1062,11 @@ Public Class PritetoMaintenanceService
         Try
             Dim uRecordset As ADODB.Recordset
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            Dim sDatabaseUser As String = ""
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -1103,11 +1103,11 @@ Public Class PritetoMaintenanceService
 
         Try
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            Dim sDatabaseUser As String = ""
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
@@ -1144,11 +1144,11 @@ Public Class PritetoMaintenanceService
 
         Try
             Dim sDatabase As String = ""
-            Dim sPassword As String = ""
-            GetDatabaseDetails(sDatabase, sPassword, sUserID, sOrganisationID)
+            Dim sDatabaseUser As String = ""
+            GetDatabaseDetails(sDatabase, sDatabaseUser, sUserID, sOrganisationID)
 
             If uDBase Is Nothing Then
-                OpenConnection(sDatabase, sPassword)
+                OpenConnection(sDatabase, sDatabaseUser)
                 bConnection = True
             End If
 
