@@ -7,16 +7,16 @@ Imports System.Runtime.Serialization
 <Serializable>
 Public Class Job
 
-    Private sJobID As Integer
+    Private iJobID As Integer
     Private sJobTitle As String
 
     <DataMember>
     Public Property JobID() As Integer
         Get
-            Return sJobID
+            Return iJobID
         End Get
         Set(ByVal value As Integer)
-            sJobID = value
+            iJobID = value
         End Set
     End Property
     <DataMember>

@@ -8,7 +8,7 @@ Imports System.Runtime.Serialization
 <Serializable>
 Public Class JobEngineerTime
 
-    Private sJobID As Integer
+    Private iJobID As Integer
     Private iUserID As Integer
     Private iOrganisationID As Integer
     Private sDTDate As String
@@ -40,10 +40,10 @@ Public Class JobEngineerTime
     <DataMember>
     Public Property JobID() As Integer
         Get
-            Return sJobID
+            Return iJobID
         End Get
         Set(ByVal value As Integer)
-            sJobID = value
+            iJobID = value
         End Set
     End Property
 

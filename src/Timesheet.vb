@@ -7,7 +7,7 @@ Imports System.Runtime.Serialization
 <Serializable>
 Public Class Timesheet
 
-    Private sLogID As Integer
+    Private iLogID As Integer
     Private iUserID As Integer
     Private iOrganisationID As Integer
     ''' <summary>
@@ -25,10 +25,10 @@ Public Class Timesheet
     <DataMember>
     Public Property LogID() As Integer
         Get
-            Return sLogID
+            Return iLogID
         End Get
         Set(ByVal value As Integer)
-            sLogID = value
+            iLogID = value
         End Set
     End Property
 
