@@ -44,32 +44,31 @@ Public Class LanneTixService
                 .CommandTimeout = 0
                 ' LeadID, Bedrooms and Cost are always sent as zero, and the empty text fields
                 ' below as "". Only the other fields come from the form.
-                .Parameters.Append(.CreateParameter("@LeadID", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 0, CInt(0)))
+                .Parameters.Append(.CreateParameter("@LeadID", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 0, 0))
                 ' First and last name are joined by one space, so "Ann" and "Lee" give "Ann Lee".
                 ' The parameter is sized at 40 characters.
-                .Parameters.Append(.CreateParameter("@Name", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 40, CStr(convertResult.fname & " " & convertResult.lname)))
-                .Parameters.Append(.CreateParameter("@EmailAddress", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 80, CStr(convertResult.email)))
+                .Parameters.Append(.CreateParameter("@Name", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 40, convertResult.fname & " " & convertResult.lname))
+                .Parameters.Append(.CreateParameter("@EmailAddress", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 80, convertResult.email))
                 ' The three address parts are joined by ", ", so an empty address2 gives "1 High
                 ' St, , Leeds".
-                .Parameters.Append(.CreateParameter("@Address", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 60, CStr(convertResult.address1 & ", " & convertResult.address2 & ", " & convertResult.city)))
-                .Parameters.Append(.CreateParameter("@PostCode", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 8, CStr(convertResult.pcode)))
-                .Parameters.Append(.CreateParameter("@ContactNumber", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 13, CStr(convertResult.tel)))
-                .Parameters.Append(.CreateParameter("@Bedrooms", ADODB.DataTypeEnum.adSmallInt, ADODB.ParameterDirectionEnum.adParamInput, 0, CInt(0)))
+                .Parameters.Append(.CreateParameter("@Address", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 60, convertResult.address1 & ", " & convertResult.address2 & ", " & convertResult.city))
+                .Parameters.Append(.CreateParameter("@PostCode", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 8, convertResult.pcode))
+                .Parameters.Append(.CreateParameter("@ContactNumber", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 13, convertResult.tel))
+                .Parameters.Append(.CreateParameter("@Bedrooms", ADODB.DataTypeEnum.adSmallInt, ADODB.ParameterDirectionEnum.adParamInput, 0, 0))
                 ' Val reads only the leading number: "250000" gives 250000, "250,000" gives 250,
                 ' and "£250,000" gives 0.
                 .Parameters.Append(.CreateParameter("@PropertyValue", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 0, Val(convertResult.valuation)))
-                .Parameters.Append(.CreateParameter("@SurveyType", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 40, CStr(convertResult.service)))
-                .Parameters.Append(.CreateParameter("@Cost", ADODB.DataTypeEnum.adCurrency, ADODB.ParameterDirectionEnum.adParamInput, 0, CInt(0)))
-                .Parameters.Append(.CreateParameter("@EnquirerRole", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, CStr("")))
-                .Parameters.Append(.CreateParameter("@LeaseOrFreeHold", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, CStr("")))
-                .Parameters.Append(.CreateParameter("@CompareCompany", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, CStr("")))
-                .Parameters.Append(.CreateParameter("@EmailSent", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 8000, CStr("")))
+                .Parameters.Append(.CreateParameter("@SurveyType", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 40, convertResult.service))
+                .Parameters.Append(.CreateParameter("@Cost", ADODB.DataTypeEnum.adCurrency, ADODB.ParameterDirectionEnum.adParamInput, 0, 0))
+                .Parameters.Append(.CreateParameter("@EnquirerRole", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, ""))
+                .Parameters.Append(.CreateParameter("@LeaseOrFreeHold", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, ""))
+                .Parameters.Append(.CreateParameter("@CompareCompany", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, ""))
+                .Parameters.Append(.CreateParameter("@EmailSent", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 8000, ""))
                 ' DateSent is text in day/month/year order with 24-hour time, taken from the
                 ' server's local clock.
-                Dim strDate As String = String.Format("{0:dd/MM/yyyy HH:mm}", Date.Now)
-                .Parameters.Append(.CreateParameter("@DateSent", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, CStr(strDate)))
-                .Parameters.Append(.CreateParameter("@DateRecieved", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, CStr("")))
-                .Parameters.Append(.CreateParameter("@Comments", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 300, CStr(convertResult.comments)))
+                .Parameters.Append(.CreateParameter("@DateSent", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, String.Format("{0:dd/MM/yyyy HH:mm}", Date.Now)))
+                .Parameters.Append(.CreateParameter("@DateRecieved", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, ""))
+                .Parameters.Append(.CreateParameter("@Comments", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 300, convertResult.comments))
 
                 .CommandText = "Leads_SaveRecord"
                 .Execute()

@@ -98,7 +98,7 @@ Public Class TimesheetService
 
             If timesheet Is Nothing Then
 
-                sqlresult.WasSuccessful = CType(0, String)
+                sqlresult.WasSuccessful = "0"
                 sqlresult.Exception = "Unable to deserialize the JSON data."
 
                 Return sqlresult
@@ -138,7 +138,7 @@ Public Class TimesheetService
 
             End With
 
-            sqlresult.WasSuccessful = CType(1, String)
+            sqlresult.WasSuccessful = "1"
             sqlresult.Exception = ""
 
         Catch ex As Exception
@@ -146,7 +146,7 @@ Public Class TimesheetService
             If Err.Number <> 0 Then
 
 
-                sqlresult.WasSuccessful = CType(0, String)
+                sqlresult.WasSuccessful = "0"
                 sqlresult.Exception = ex.Message
 
                 Return sqlresult
@@ -416,7 +416,7 @@ Public Class TimesheetService
 
             If jobEngineerTime Is Nothing Then
 
-                sqlresult.WasSuccessful = CType(0, String)
+                sqlresult.WasSuccessful = "0"
                 sqlresult.Exception = "Unable to deserialize the JSON data."
 
                 Return sqlresult
@@ -462,7 +462,7 @@ Public Class TimesheetService
 
             End With
 
-            sqlresult.WasSuccessful = CType(1, String)
+            sqlresult.WasSuccessful = "1"
             sqlresult.Exception = ""
 
         Catch ex As Exception
@@ -470,7 +470,7 @@ Public Class TimesheetService
             If Err.Number <> 0 Then
 
 
-                sqlresult.WasSuccessful = CType(0, String)
+                sqlresult.WasSuccessful = "0"
                 sqlresult.Exception = ex.Message
 
                 Return sqlresult
